@@ -46,7 +46,7 @@ Public Module RegKey
         Catch ex As Exception
             strErr = ex.Message
             If ErrShow = True Then
-                MsgBox(ex.Message, MsgBoxStyle.Critical + MsgBoxStyle.OK, "Error!")
+                MsgBox(ex.Message, MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "Error!")
             End If
         Finally
             ' strErr stays Nothing unless an exception was caught, and Nothing compares equal to
@@ -97,7 +97,7 @@ Public Module RegKey
             If Not regKeyRoot Is Nothing Then regValue = regKeyRoot.GetValue(ValueName)
         Catch ex As Exception
             If ErrShow = True Then
-                MsgBox(ex.Message, MsgBoxStyle.Critical + MsgBoxStyle.OK, "Error!")
+                MsgBox(ex.Message, MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "Error!")
             End If
             strErr = ex.Message
         Finally
@@ -201,7 +201,7 @@ Public Module RegKey
             If Not regKeyRoot Is Nothing Then SubKeys = regKeyRoot.GetSubKeyNames()
         Catch ex As Exception
             If ErrShow = True Then
-                MsgBox(ex.Message, MsgBoxStyle.Critical + MsgBoxStyle.OK, "Error!")
+                MsgBox(ex.Message, MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "Error!")
             End If
             strErr = ex.Message
         End Try
@@ -240,7 +240,7 @@ Public Module RegKey
             If Not regKeyRoot Is Nothing Then Values = regKeyRoot.GetValueNames()
         Catch ex As Exception
             If ErrShow = True Then
-                MsgBox(ex.Message, MsgBoxStyle.Critical + MsgBoxStyle.OK, "Error!")
+                MsgBox(ex.Message, MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "Error!")
             End If
             strErr = ex.Message
         End Try
