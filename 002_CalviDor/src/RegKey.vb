@@ -53,10 +53,16 @@ Public Module RegKey
             ' "". The key is created and the save repeated only when opening returned Nothing
             ' without an error.
             If strErr = "" And regKeyRoot Is Nothing Then
-                CreateReg(regKeyHive, Key)
-                ' The repeated call opens the key that CreateReg just made and writes the value
-                ' there.
-                SaveRegistry(Hive, Key, ValueName, NewValue, ErrShow)
+                Try
+                    CreateReg(regKeyHive, Key)
+                    ' The repeated call opens the key that CreateReg just made and writes the value
+                    ' there.
+                    SaveRegistry(Hive, Key, ValueName, NewValue, ErrShow)
+                Catch ex As Exception
+                    If ErrShow = True Then
+                        MsgBox(ex.Message, MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "Error!")
+                    End If
+                End Try
             End If
         End Try
 
@@ -161,11 +167,12 @@ Public Module RegKey
                 ' The path up to, but not including, the backslash found at position i.
                 sKeyParent = Left(sKey, i - 1)
                 regSubKey = objParent.OpenSubKey(sKeyParent)
-                If regSubKey Is Nothing Then objParent.CreateSubKey(sKeyParent)
+                If regSubKey Is Nothing Then regSubKey = objParent.CreateSubKey(sKeyParent)
+                If Not regSubKey Is Nothing Then regSubKey.Close()
             End If
         Next
         regSubKey = objParent.OpenSubKey(sKey)
-        If regSubKey Is Nothing Then objParent.CreateSubKey(sKey)
+        If regSubKey Is Nothing Then regSubKey = objParent.CreateSubKey(sKey)
         If Not regSubKey Is Nothing Then regSubKey.Close()
         ' Closes the key passed in, so the caller's handle is closed as well.
         If Not objParent Is Nothing Then objParent.Close()

@@ -17,6 +17,11 @@ Public Class RegKeyTests
         Dim nested As String = TestKey & "\Outer\Inner"
         SaveRegistry(RegistryHive.CurrentUser, nested, "Colour", "blue", False)
         Assert.Equal("blue", GetRegistry(RegistryHive.CurrentUser, nested, "Colour", "none", False))
+        ' Under Mono a key whose name is longer than a file name may be cannot be created; with
+        ' ErrShow False that failure stays silent and nothing is saved.
+        Dim uncreatable As String = TestKey & "\" & New String("ä"c, 200)
+        SaveRegistry(RegistryHive.CurrentUser, uncreatable, "Colour", "blue", False)
+        Assert.Equal("none", GetRegistry(RegistryHive.CurrentUser, uncreatable, "Colour", "none", False))
     End Sub
 
     <Fact>
