@@ -181,7 +181,6 @@ Public Module RegKey
     ''' Returns Nothing when the key is missing or an error occurs.
     ''' </summary>
     Public Function GetSubKeys(ByVal Hive As RegistryHive, ByVal Key As String, Optional ByRef ErrShow As Boolean = True) As String()
-        Dim strErr As String
         Dim regKeyHive As RegistryKey
         Dim regKeyRoot As RegistryKey
 
@@ -210,7 +209,6 @@ Public Module RegKey
             If ErrShow = True Then
                 MsgBox(ex.Message, MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "Error!")
             End If
-            strErr = ex.Message
         End Try
         If Not regKeyRoot Is Nothing Then regKeyRoot.Close()
         If Not regKeyHive Is Nothing Then regKeyHive.Close()
@@ -220,7 +218,6 @@ Public Module RegKey
     ''' Returns Nothing when the key is missing or an error occurs.
     ''' </summary>
     Public Function GetValues(ByVal Hive As RegistryHive, ByVal Key As String, Optional ByRef ErrShow As Boolean = True) As String()
-        Dim strErr As String
         Dim regKeyHive As RegistryKey
         Dim regKeyRoot As RegistryKey
 
@@ -249,7 +246,6 @@ Public Module RegKey
             If ErrShow = True Then
                 MsgBox(ex.Message, MsgBoxStyle.Critical + MsgBoxStyle.OkOnly, "Error!")
             End If
-            strErr = ex.Message
         End Try
         If Not regKeyRoot Is Nothing Then regKeyRoot.Close()
         If Not regKeyHive Is Nothing Then regKeyHive.Close()
