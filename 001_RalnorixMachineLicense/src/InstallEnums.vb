@@ -1,21 +1,23 @@
 Option Strict On
 Option Explicit On
 
+''' <summary>
+''' Numbers are fixed per member. Stored or compared values would shift if members were
+''' renumbered.
+''' </summary>
 Public Enum InstallationModes
     ''' <summary>
     ''' Zero is this member, so an unset value means activation is required.
     ''' </summary>
     SyncActivationRequired = 0
     SyncAllowDeferred = 1
-    ''' <summary>
-    ''' Numbers are fixed per member. Stored or compared values would shift if members were
-    ''' renumbered.
-    ''' </summary>
     AsyncAllowDeferred = 2
 End Enum
 
 ''' <summary>
-''' The results from the validation and installation procedures
+''' The results from the validation and installation procedures.
+''' These numbers differ from SigningResults (InvalidCode is 100 here but 2 there). Values must
+''' be mapped by member, never cast between the two enums. New codes need an unused number.
 ''' </summary>
 Public Enum InstallErrorResults
     ''' Successful installation with no errors
@@ -53,9 +55,5 @@ Public Enum InstallErrorResults
     ' Encoding Certificate to save failed - possibly a permissions issure (this is normally not a necessary step and can't
     ' result from a user-granted token.
     CertSaveError = 107
-    ''' <summary>
-    ''' These numbers differ from SigningResults (InvalidCode is 100 here but 2 there). Values must
-    ''' be mapped by member, never cast between the two enums. New codes need an unused number.
-    ''' </summary>
     NoOperationCalled = 108
 End Enum
